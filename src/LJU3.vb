@@ -90,6 +90,7 @@ Public Class LJU3
     Public Sub Process()
         'AnyChanges will be set by the events fired from the port object processing
         AnyChanges = False
+        _CycleCount += 1
 
         'clear all current actions...
         For i As Int16 = 0 To 19

@@ -53,4 +53,13 @@ Public Class LJU3Tests
         Assert.Equal(2, Change.Status.Count(Function(s) s))
     End Sub
 
+    <Fact>
+    Public Sub WatchdogCountsEveryProcess()
+        Dim Device As New LJU3(103, Configs())
+        For Poll As Integer = 1 To 3
+            Device.Process()
+        Next
+        Assert.Equal(3L, Device.Watchdog())
+    End Sub
+
 End Class
